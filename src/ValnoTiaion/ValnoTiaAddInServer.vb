@@ -1,0 +1,248 @@
+Imports System.Runtime.InteropServices
+Imports Inventor
+
+Namespace ValnoTiaion
+
+    ''' <summary>
+    ''' This is the primary AddIn Server class that implements the ApplicationAddInServer interface
+    ''' that all Inventor AddIns are required to implement. The communication between Inventor and
+    ''' the AddIn is via the methods on this interface.
+    ''' </summary>
+    <GuidAttribute("1a47c18f-f1af-4fff-a4f0-944dbe3d64fb")>
+    <ProgIdAttribute("ValnoTia.StandardAddInServer")>
+    Public Class ValnoTiaAddInServer
+        Implements Inventor.ApplicationAddInServer, SCIMConnectACIM
+
+        ' Inventor application object.
+        Private m_inventorApplication As Inventor.Application = Nothing
+        ''' <summary>
+        ''' All four command fields start as Nothing. The handlers below use them without checks, so
+        ''' they must be set before any reset or environment event arrives.
+        ''' </summary>
+        Private m_ValnoTiaCmd As ValnoTiaCmd = Nothing
+        Private m_MfgPropertiesCmd As MfgPropertiesCmd = Nothing
+        Private m_addInCLSIDString As String
+        Private m_SylaNiaSettingsCmd As SylaNia3DSettings = Nothing
+        Private m_SylaNiaHelpCmd As SylaNia3DHelp
+        Private m_userInterfaceEvents As UserInterfaceEvents
+
+        ''' <summary>
+        ''' Returning the server itself lets automation clients reach SCIMConnect through this
+        ''' object.
+        ''' </summary>
+        Public ReadOnly Property Automation() As Object Implements ApplicationAddInServer.Automation
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public Sub ExecuteCommand(ByVal commandID As Integer) Implements ApplicationAddInServer.ExecuteCommand
+        End Sub
+
+        ''' <summary>
+        ''' The same four button definitions go on both the part and the assembly command bar. The
+        ''' empty Catch means that if a command field is still Nothing, the loop stops at that
+        ''' button and the bar keeps whatever was already added.
+        ''' </summary>
+        Public Sub UserInterfaceEvents_OnResetCommandBars(commandBars As ObjectsEnumerator, context As NameValueMap)
+            Try
+                For Each CommandBar As CommandBar In commandBars
+                    'add to environment
+                    If CommandBar.InternalName = "PMxPartFeatureCmdBar" Then
+                        CommandBar.Controls.AddButton(m_MfgPropertiesCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+                    End If
+
+                    ' Check to see if the command bar is the one for the assembly environment
+                    If CommandBar.InternalName = "AMxAssemblyPanelCmdBar" Then
+                        CommandBar.Controls.AddButton(m_MfgPropertiesCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                        CommandBar.Controls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+                    End If
+                Next
+            Catch
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Every button definition is shared by the part, assembly and sheet-metal environments, so
+        ''' the last event to arrive decides its state. Moving from one of these environments to
+        ''' another relies on the old one's suspend coming before the new one's activate or resume.
+        ''' </summary>
+        Public Sub UserInterfaceEvents_OnEnvironmentChange(environment As Environment, environmentState As EnvironmentStateEnum, beforeOrAfter As EventTimingEnum, context As NameValueMap, ByRef handlingCode As HandlingCodeEnum)
+            Dim envName As String
+            Try
+                envName = environment.InternalName
+
+                ' Activate and resume enable the four buttons, and suspend and terminate disable
+                ' them. Any other environment or state leaves them as they were.
+                If envName = "PMxPartEnvironment" Then
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = False
+                    End If
+                End If
+
+                If envName = "AMxAssemblyEnvironment" Then
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = False
+                    End If
+                End If
+
+                ' Sheet metal gets its own branch because its internal name differs from the plain
+                ' part environment, even though it opens on part documents.
+                If envName = "MBxSheetMetalEnvironment" Then
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_MfgPropertiesCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_ValnoTiaCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaSettingsCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                    If environmentState = EnvironmentStateEnum.kActivateEnvironmentState Or environmentState = EnvironmentStateEnum.kResumeEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = True
+                    End If
+                    If environmentState = EnvironmentStateEnum.kSuspendEnvironmentState Or environmentState = EnvironmentStateEnum.kTerminateEnvironmentState Then
+                        m_SylaNiaHelpCmd.ButtonDefinition.Enabled = False
+                    End If
+
+                End If
+
+                ' Reported as not handled so that Inventor still completes its own environment
+                ' change. If any button access above throws, this line is skipped and handlingCode
+                ' keeps the value passed in.
+                handlingCode = HandlingCodeEnum.kEventNotHandled
+            Catch
+
+            End Try
+
+        End Sub
+
+        ''' <summary>
+        ''' The part panel is built first, so an exception there also leaves the assembly panel
+        ''' unbuilt. The message box is the only sign of such a failure.
+        ''' </summary>
+        Public Sub UserInterfaceEvents_OnResetRibbonInterface(context As NameValueMap)
+            Try
+
+                Dim ribbons As Ribbons = m_inventorApplication.UserInterfaceManager.Ribbons
+                Dim ribbonAssm As Ribbon = ribbons("Assembly")
+                ' Placed after the target add-ins panel, not before it, because of the trailing
+                ' False. The internal name and client ID must stay distinct from those of the
+                ' assembly panel.
+                Dim ribbonpanel2 As RibbonPanel = ribbons("Part").RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "PartEnvironmentsRouterCIM3DPanel", "PartRouterCIM3DClientID", "id_PanelP_EnvironmentsAddIns", False)
+                ' The two True arguments show this first button with a large icon and its text.
+                ' The other three use the defaults.
+                ribbonpanel2.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
+                ribbonpanel2.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                ribbonpanel2.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                ribbonpanel2.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+
+                Dim ribbonpanel3 As RibbonPanel = ribbonAssm.RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "AssmEnvironmentsRouterCIM3DPanel", "AssmRouterCIM3DClientID", "id_PanelA_EnvironmentsAddIns", False)
+                ribbonpanel3.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
+                ribbonpanel3.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                ribbonpanel3.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                ribbonpanel3.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+
+            Catch ex As Exception
+                MsgBox(ex.ToString())
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' The name must be the full manifest resource name, including any namespace prefix. If no
+        ''' resource matches, the stream is Nothing and the Icon constructor fails.
+        ''' </summary>
+        Private Function GetEmbeddedIcon(strName As String) As System.Drawing.Icon
+            Dim strIconResourceName As String
+            Dim oStream As System.IO.Stream
+            Dim oIcon As System.Drawing.Icon
+
+            strIconResourceName = strName
+
+            'Load the icon from resources
+            oStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strIconResourceName)
+
+            oIcon = New System.Drawing.Icon(oStream)
+
+            Return oIcon
+        End Function
+
+        ''' <summary>
+        ''' This forwards straight to the command object, so m_ValnoTiaCmd must already be set when
+        ''' a client calls in.
+        ''' </summary>
+        Public Sub SCIMConnect() Implements SCIMConnectACIM.SCIMConnect
+
+            m_ValnoTiaCmd.ExecuteCommand(True)
+
+        End Sub
+
+
+    End Class
+
+End Namespace
