@@ -15,6 +15,23 @@ Class ChangeProcessor
         m_parentRequest = parentRequest
     End Sub
 
+    ''' <summary>
+    ''' Takes the host's change processor from the change definition, hooks its events to the
+    ''' handlers below and runs it on the document.
+    ''' </summary>
+    Public Sub Connect(ByVal application As Inventor.Application, ByVal changeDefinition As Object, ByVal document As Inventor._Document)
+        m_changeProcessor = changeDefinition.CreateChangeProcessor()
+        AddHandler m_changeProcessor.OnExecute, AddressOf ChangeProcessorEvents_OnExecute
+        AddHandler m_changeProcessor.OnTerminate, AddressOf ChangeProcessorEvents_OnTerminate
+        m_changeProcessor.Execute(document)
+    End Sub
+
+    Public Sub Disconnect()
+        RemoveHandler m_changeProcessor.OnExecute, AddressOf ChangeProcessorEvents_OnExecute
+        RemoveHandler m_changeProcessor.OnTerminate, AddressOf ChangeProcessorEvents_OnTerminate
+        m_changeProcessor = Nothing
+    End Sub
+
 
     Public Sub ChangeProcessorEvents_OnExecute(Document As Inventor._Document, Context As Inventor.NameValueMap, ByRef Succeeded As Boolean)
 

@@ -36,6 +36,53 @@ Namespace ValnoTiaion
             End Get
         End Property
 
+        ''' <summary>
+        ''' Creates the four commands with their buttons under the add-in's client id, hooks the
+        ''' host's user-interface events and, on the first load, builds the ribbon panels.
+        ''' </summary>
+        Public Sub Activate(ByVal addInSiteObject As Inventor.ApplicationAddInSite, ByVal firstTime As Boolean) Implements Inventor.ApplicationAddInServer.Activate
+            m_inventorApplication = addInSiteObject.Application
+            objInvApp = m_inventorApplication
+
+            Dim addInGuid As GuidAttribute = CType(System.Attribute.GetCustomAttribute(GetType(ValnoTiaAddInServer), GetType(GuidAttribute)), GuidAttribute)
+            m_addInCLSIDString = "{" & addInGuid.Value.ToUpper & "}"
+
+            m_ValnoTiaCmd = New ValnoTiaCmd
+            m_ValnoTiaCmd.CreateButton(m_inventorApplication, "SylaNia 3D Connect", "ValnoTia:ValnoTiaCmd", m_addInCLSIDString)
+            m_MfgPropertiesCmd = New MfgPropertiesCmd
+            m_MfgPropertiesCmd.CreateButton(m_inventorApplication, "Manufacturing Properties", "ValnoTia:MfgPropertiesCmd", m_addInCLSIDString)
+            m_SylaNiaSettingsCmd = New SylaNia3DSettings
+            m_SylaNiaSettingsCmd.CreateButton(m_inventorApplication, "Settings", "ValnoTia:SylaNia3DSettings", m_addInCLSIDString)
+            m_SylaNiaHelpCmd = New SylaNia3DHelp
+            m_SylaNiaHelpCmd.CreateButton(m_inventorApplication, "Help", "ValnoTia:SylaNia3DHelp", m_addInCLSIDString)
+
+            m_userInterfaceEvents = m_inventorApplication.UserInterfaceManager.UserInterfaceEvents
+            AddHandler m_userInterfaceEvents.OnResetCommandBars, AddressOf UserInterfaceEvents_OnResetCommandBars
+            AddHandler m_userInterfaceEvents.OnEnvironmentChange, AddressOf UserInterfaceEvents_OnEnvironmentChange
+            AddHandler m_userInterfaceEvents.OnResetRibbonInterface, AddressOf UserInterfaceEvents_OnResetRibbonInterface
+
+            If firstTime Then
+                UserInterfaceEvents_OnResetRibbonInterface(Nothing)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Unhooks the user-interface events and lets go of the commands and the host.
+        ''' </summary>
+        Public Sub Deactivate() Implements Inventor.ApplicationAddInServer.Deactivate
+            RemoveHandler m_userInterfaceEvents.OnResetCommandBars, AddressOf UserInterfaceEvents_OnResetCommandBars
+            RemoveHandler m_userInterfaceEvents.OnEnvironmentChange, AddressOf UserInterfaceEvents_OnEnvironmentChange
+            RemoveHandler m_userInterfaceEvents.OnResetRibbonInterface, AddressOf UserInterfaceEvents_OnResetRibbonInterface
+            m_userInterfaceEvents = Nothing
+
+            m_ValnoTiaCmd = Nothing
+            m_MfgPropertiesCmd = Nothing
+            m_SylaNiaSettingsCmd = Nothing
+            m_SylaNiaHelpCmd = Nothing
+            m_inventorApplication = Nothing
+            objInvApp = Nothing
+        End Sub
+
         Public Sub ExecuteCommand(ByVal commandID As Integer) Implements ApplicationAddInServer.ExecuteCommand
         End Sub
 

@@ -1,0 +1,59 @@
+Imports System.Reflection
+Imports ValnoTia.ValnoTiaion
+
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module TestSupport
+
+    ''' <summary>
+    ''' Copies the example documents into a new folder and starts the host on one of them.
+    ''' </summary>
+    Public Function StartOn(ByVal documentName As String, Optional ByVal environmentName As String = Nothing) As (Application As Inventor.Application, AddIn As ValnoTiaAddInServer)
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ValnoTiaTests", Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        For Each file As String In IO.Directory.GetFiles(IO.Path.Combine(AppFolder, "..", "example", "docs"))
+            IO.File.Copy(file, IO.Path.Combine(folder, IO.Path.GetFileName(file)))
+        Next
+        Return Example.Host.Start(IO.Path.Combine(folder, documentName), environmentName)
+    End Function
+
+    Public Function Buttons(ByVal application As Inventor.Application) As List(Of Inventor.ButtonDefinition)
+        Return application.CommandManager.ControlDefinitions
+    End Function
+
+End Module
+
+''' <summary>
+''' Reads and closes the message boxes that a job shows, and hands the first other modal form to an
+''' action, from a WinForms timer on the test's own thread.
+''' </summary>
+Public Class ModalWatcher
+    Implements IDisposable
+
+    Private WithEvents m_timer As New Timer With {.Interval = 100}
+    Private m_onForm As Action(Of Form)
+    Public ReadOnly Messages As New List(Of String)
+
+    Public Sub New(Optional ByVal onForm As Action(Of Form) = Nothing)
+        m_onForm = onForm
+        m_timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles m_timer.Tick
+        For Each openForm As Form In Application.OpenForms.Cast(Of Form).ToList()
+            Dim textField As FieldInfo = openForm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If textField IsNot Nothing Then
+                Messages.Add(openForm.Text & ": " & textField.GetValue(openForm))
+                openForm.Close()
+            ElseIf m_onForm IsNot Nothing AndAlso openForm.Modal Then
+                Dim onForm As Action(Of Form) = m_onForm
+                m_onForm = Nothing
+                onForm(openForm)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_timer.Dispose()
+    End Sub
+End Class
