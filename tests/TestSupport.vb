@@ -48,7 +48,12 @@ Public Class ModalWatcher
             ElseIf m_onForm IsNot Nothing AndAlso openForm.Modal Then
                 Dim onForm As Action(Of Form) = m_onForm
                 m_onForm = Nothing
-                onForm(openForm)
+                Try
+                    onForm(openForm)
+                Catch ex As Exception
+                    Messages.Add(ex.ToString())
+                    openForm.Close()
+                End Try
             End If
         Next
     End Sub
