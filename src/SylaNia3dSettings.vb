@@ -146,9 +146,7 @@ Class SylaNia3DSettings
 
             If oPropertySets IsNot Nothing Then
                 For Each oPropertySet As PropertySet In oPropertySets
-                    ' This name is compared as written, while the two standard set names are
-                    ' compared after ToUpper.
-                    If oPropertySet.Name = "INVENTOR USER DEFINED PROPERTIES" Then
+                    If oPropertySet.Name.ToUpper = "INVENTOR USER DEFINED PROPERTIES" Then
 
                         For Each oProperty In oPropertySet
                             ' Dictionary.Add throws on a duplicate key. A name seen again keeps
