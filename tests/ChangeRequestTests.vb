@@ -1,0 +1,32 @@
+Imports System.Reflection
+Imports Xunit
+
+Public Class ChangeRequestTests
+
+    ''' <summary>
+    ''' A caller's request: it changes the document's description.
+    ''' </summary>
+    Private Class DescriptionRequest
+        Inherits ChangeRequest
+
+        Public Overrides Sub OnExecute(ByVal document As Inventor.Document, ByVal context As Inventor.NameValueMap, ByVal succeeded As Boolean)
+            document.PropertySets.Item("Design Tracking Properties").Item("Description").Value = "Changed by request"
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ExecuteRunsTheRequestThroughTheChangeProcessorWhoseEndTerminatesIt()
+        Dim session = StartOn("Side.ipt")
+        Dim document As Inventor.Document = session.Application.ActiveDocument
+        Dim request As New DescriptionRequest
+        Dim processorField As FieldInfo = GetType(ChangeRequest).GetField("m_changeProcessor", BindingFlags.NonPublic Or BindingFlags.Instance)
+
+        request.Terminate()
+        request.Execute(session.Application, New Inventor.ChangeDefinition, document)
+
+        Assert.Equal("Changed by request", document.PropertySets.Item("Design Tracking Properties").Item("Description").Value)
+        Assert.Null(processorField.GetValue(request))
+        request.Terminate()
+    End Sub
+
+End Class
