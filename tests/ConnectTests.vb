@@ -3,8 +3,6 @@ Imports Xunit
 
 Public Class ConnectTests
 
-    Private ReadOnly AcadLog As String = IO.Path.Combine(IO.Path.GetTempPath(), "SylaNia3D", "acad.log")
-
     Public Sub New()
         ' What the product's installer does for the AX edition; the version check reads it.
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\BRAVINOR.COM\Applications\SylaNia3D", "ApplicationGUID", "bb19aee3-5136-42d4-857a-5610cf341489")
@@ -24,11 +22,7 @@ Public Class ConnectTests
             End If
             Assert.Empty(watcher.Messages)
         End Using
-        Dim deadline As Date = Date.Now.AddSeconds(10)
-        While Process.GetProcessesByName("acad").Length > 0 And Date.Now < deadline
-            Threading.Thread.Sleep(100)
-        End While
-        Assert.Empty(Process.GetProcessesByName("acad"))
+        WaitForAcadToEnd()
         Return IO.File.ReadAllText(AcadLog)
     End Function
 

@@ -3,7 +3,6 @@ Imports Xunit
 
 Public Class LinkTests
 
-    Private ReadOnly AcadLog As String = IO.Path.Combine(IO.Path.GetTempPath(), "SylaNia3D", "acad.log")
     Private ReadOnly Settings As New clsCommonSettings
 
     Public Sub New()
@@ -11,11 +10,7 @@ Public Class LinkTests
     End Sub
 
     Private Function LogAfterAcadEnded() As String()
-        Dim deadline As Date = Date.Now.AddSeconds(10)
-        While Process.GetProcessesByName("acad").Length > 0 And Date.Now < deadline
-            Threading.Thread.Sleep(100)
-        End While
-        Assert.Empty(Process.GetProcessesByName("acad"))
+        WaitForAcadToEnd()
         Return IO.File.ReadAllLines(AcadLog)
     End Function
 

@@ -5,6 +5,8 @@ Imports ValnoTia.ValnoTiaion
 
 Public Module TestSupport
 
+    Public ReadOnly AcadLog As String = IO.Path.Combine(IO.Path.GetTempPath(), "SylaNia3D", "acad.log")
+
     ''' <summary>
     ''' Copies the example documents into a new folder and starts the host on one of them.
     ''' </summary>
@@ -16,6 +18,17 @@ Public Module TestSupport
         Next
         Return Example.Host.Start(IO.Path.Combine(folder, documentName), environmentName)
     End Function
+
+    ''' <summary>
+    ''' Waits until no acad program runs, and fails if one still does after 10 s.
+    ''' </summary>
+    Public Sub WaitForAcadToEnd()
+        Dim deadline As Date = Date.Now.AddSeconds(10)
+        While Process.GetProcessesByName("acad").Length > 0 And Date.Now < deadline
+            Threading.Thread.Sleep(100)
+        End While
+        Xunit.Assert.Empty(Process.GetProcessesByName("acad"))
+    End Sub
 
     Public Function Buttons(ByVal application As Inventor.Application) As List(Of Inventor.ButtonDefinition)
         Return application.CommandManager.ControlDefinitions

@@ -39,12 +39,6 @@ Namespace Inventor
             m_application = application
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_documents.Count
-            End Get
-        End Property
-
         ''' <summary>
         ''' Opens the document file, and the files it references, once; a visible open makes it the
         ''' active document.
