@@ -13,9 +13,12 @@ Public Class PropertiesTests
         End Using
     End Function
 
+    Private Function DocumentNamed(ByVal application As Inventor.Application, ByVal fileName As String) As Inventor.Document
+        Return application.Documents.Cast(Of Inventor.Document).Single(Function(d) IO.Path.GetFileName(d.FullFileName) = fileName)
+    End Function
+
     Private Function Value(ByVal application As Inventor.Application, ByVal fileName As String, ByVal setName As String, ByVal propertyName As String) As String
-        Dim document As Inventor.Document = application.Documents.Cast(Of Inventor.Document).Single(Function(d) IO.Path.GetFileName(d.FullFileName) = fileName)
-        Return document.PropertySets.Item(setName).Item(propertyName).Value
+        Return DocumentNamed(application, fileName).PropertySets.Item(setName).Item(propertyName).Value
     End Function
 
     Private Function Codes(ByVal grid As DataGridView) As String()
@@ -104,10 +107,10 @@ Public Class PropertiesTests
     Public Sub ApplyToAnAssemblyWritesTheCodeToThePartsThatPassTheFilters()
         Dim session = StartOn("Cabinet.iam")
         Dim application As Inventor.Application = session.Application
-        application.Documents.Cast(Of Inventor.Document).Single(Function(d) d.FullFileName.EndsWith("Side.ipt")).Area = 0
+        DocumentNamed(application, "Side.ipt").Area = 0
         Dim summary As String = "Inventor Summary Information"
         Dim tracking As String = "Design Tracking Properties"
-        application.Documents.Cast(Of Inventor.Document).Single(Function(d) d.FullFileName.EndsWith("Shelf.ipt")).PropertySets.Item(summary).Item("Comments").Value = "  Edge band  "
+        DocumentNamed(application, "Shelf.ipt").PropertySets.Item(summary).Item("Comments").Value = "  Edge band  "
 
         Dim messages = OnDialog(session, Sub(dialog)
                                              dialog.txtMatCode.Text = "mdf075"
