@@ -38,6 +38,8 @@ Public Module PublicFunctions
         table.Columns.Add("MatDesc", GetType(String))
         table.Columns.Add("MatCode", GetType(String))
         table.Columns.Add("Thickness", GetType(Double))
+        ' Codes come only from the settings file; Mono's grid, bound before the table is filled, would add blank rows.
+        table.DefaultView.AllowNew = False
         Return table
     End Function
 

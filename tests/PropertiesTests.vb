@@ -33,6 +33,7 @@ Public Class PropertiesTests
         Dim messages = OnDialog(session, Sub(dialog)
                                              shown.AddRange({dialog.lblName.Text, dialog.lblPartName.Text, dialog.lblPartDesc.Text, dialog.txtMatCode.Text,
                                                              CType(dialog.gvMatCodes.DataSource, BindingSource).DataSource Is MatCodesTbl, MatCodesTbl.Rows.Count,
+                                                             String.Join("|", dialog.gvMatCodes.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("MatCode").Value)),
                                                              dialog.gvMatCodes.Columns("MaterialID").Visible, dialog.gvMatCodes.Columns("Thickness").DefaultCellStyle.Format,
                                                              String.Join("|", dialog.cboMaterial.Items.Cast(Of String)), String.Join("|", dialog.cboCode.Items.Cast(Of String)),
                                                              String.Join("|", dialog.cboThickness.Items.Cast(Of String))})
@@ -40,7 +41,7 @@ Public Class PropertiesTests
                                          End Sub)
 
         Assert.Empty(messages)
-        Assert.Equal(New Object() {"Assembly Name:", "Cabinet", "Base cabinet", "", True, 5, False, "N4", "All|Birch Plywood|MDF", "All|BP075", "All|0.7500"}, shown)
+        Assert.Equal(New Object() {"Assembly Name:", "Cabinet", "Base cabinet", "", True, 5, "BP075|BP050|MDF075|MEL075|ACR025", False, "N4", "All|Birch Plywood|MDF", "All|BP075", "All|0.7500"}, shown)
     End Sub
 
     <Fact>
