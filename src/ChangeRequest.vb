@@ -6,9 +6,10 @@ Class ChangeRequest
     End Sub
 
     ''' <summary>
-    ''' The base version does nothing. A derived request overrides it to apply the change.
+    ''' The base version does nothing. A derived request overrides it to apply the change, and
+    ''' sets succeeded to False when the change failed.
     ''' </summary>
-    Public Overridable Sub OnExecute(ByVal document As Inventor.Document, ByVal context As Inventor.NameValueMap, ByVal succeeded As Boolean)
+    Public Overridable Sub OnExecute(ByVal document As Inventor.Document, ByVal context As Inventor.NameValueMap, ByRef succeeded As Boolean)
 
     End Sub
 

@@ -123,8 +123,9 @@ Class SylaNia3DHelp
 
         EnableInteraction()
 
-        ' The setter reads DocumentType, so this line throws when no document is active.
-        ActiveDoc = PublicFunctions.objInvApp.ActiveDocument
+        ' The setter reads DocumentType, so it is skipped when no document is active; the help
+        ' needs none.
+        If PublicFunctions.objInvApp.ActiveDocument IsNot Nothing Then ActiveDoc = PublicFunctions.objInvApp.ActiveDocument
 
         ExecuteCommand(False)
 

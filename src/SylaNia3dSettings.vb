@@ -115,10 +115,13 @@ Class SylaNia3DSettings
 
         EnableInteraction()
 
-        ' This must come before ExecuteCommand, which branches on IsAssembly.
-        ActiveDoc = PublicFunctions.objInvApp.ActiveDocument
+        ' This must come before ExecuteCommand, which branches on IsAssembly. With no document
+        ' active there are no property names to hand on, so neither runs.
+        If PublicFunctions.objInvApp.ActiveDocument IsNot Nothing Then
+            ActiveDoc = PublicFunctions.objInvApp.ActiveDocument
 
-        ExecuteCommand(False)
+            ExecuteCommand(False)
+        End If
 
         DisableInteraction()
 

@@ -202,6 +202,7 @@ Friend Class ValnoTiaCmd
             SaveCopyAsDWG3D()
         Catch myERROR As Exception
             MessageBox.Show("Developing AutoCAD Drawing: " & myERROR.ToString)
+            oTransaction.Abort()
             objFrmProgress.Close()
             Exit Sub
         End Try
@@ -218,6 +219,7 @@ Friend Class ValnoTiaCmd
             End If
         Catch myERROR As Exception
             MessageBox.Show("Writing Part Names: " & myERROR.ToString)
+            oTransaction.Abort()
             objFrmProgress.Close()
             Exit Sub
         End Try
@@ -399,6 +401,7 @@ Friend Class ValnoTiaCmd
         Dim Command2 As String
         Dim DrwgPath As String
         Dim ActionString As String
+        Dim bConnected As Boolean = False
         Try
             objInvApp.UserInterfaceManager.DoEvents()
 
@@ -548,7 +551,10 @@ Friend Class ValnoTiaCmd
             objSCIMCom.SetVar("USERS3", "")
             objSCIMCom.SetVar("USERS4", "")
 
-            objSCIMCom.SCIMCONNECT()
+            bConnected = objSCIMCom.SCIMCONNECT()
+            ' An import that did not start never sets USERI3 back to 0, so it is reported here and
+            ' not waited for.
+            If bConnected = False Then Throw New Exception("AutoCAD did not start the SylaNia 3D import.")
         Catch ex As Exception
             Dim ExceptionStr As String = ex.Message.ToString()
             MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
@@ -557,9 +563,8 @@ Friend Class ValnoTiaCmd
         System.Threading.Thread.Sleep(3000)
         iStage = iStage + 1
         Try
-            ' Waits with no time limit until USERI3 reads "0". An exception while reading ends the
-            ' wait through the Catch.
-            While objSCIMCom.GetVar("USERI3") <> "0" '(0:No Scim Import/Export in AutoCAD happening)
+            ' Once the import has started, waits until USERI3 reads "0". A failed read also gives "0".
+            While bConnected AndAlso objSCIMCom.GetVar("USERI3") <> "0" '(0:No Scim Import/Export in AutoCAD happening)
                 System.Threading.Thread.Sleep(1000)
                 Application.DoEvents()
             End While

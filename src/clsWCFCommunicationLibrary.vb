@@ -42,15 +42,14 @@ Public Class clsWCFCommunicationLibrary
         CreateWCFStartUpFlag()
         dMsgBox("Before CreateWCFStartUpFlag")
 
-        ' This keeps the path as configured, before the fallback below replaces it, so the year
-        ' checks further down look at the original path and not the substitute.
+        ' This keeps the path as configured, before the fallback below replaces it.
         Dim sAppstring As String = WCFSettings.CurrentAcadPath
 
         If WCFSettings.NoWCF = False Then
 
             If My.Computer.FileSystem.FileExists(WCFSettings.CurrentAcadPath) = False Then
-                ' ACAD3 is tried first, then ACAD2, then ACAD1. If none exists, CurrentAcadPath
-                ' keeps its old value and block 2 skips the launch.
+                ' ACAD3 is tried first, then ACAD2, then ACAD1. If none exists, block 1 searches the
+                ' install folder.
                 If My.Computer.FileSystem.FileExists(WCFSettings.ACAD3) = True Then
                     WCFSettings.CurrentAcadPath = WCFSettings.ACAD3
                 Else
@@ -90,23 +89,25 @@ Public Class clsWCFCommunicationLibrary
                     'code to check to see if the "current" application currently running, matches one of the pre-set versions
                     'And add it to the list if it is a vallid version.
 
-                    If sAppstring.Contains("2025") = True Then
-                        ' The years are checked in the order 2025, 2024, 2023, and only the first
-                        ' match is stored. A path containing none of them leaves every setting
-                        ' unchanged.
-                        WCFSettings.ACAD3 = sAppstring
-                        WCFSettings.CurrentAcadPath = sAppstring
-                    Else
-                        If sAppstring.Contains("2024") = True Then
-                            WCFSettings.ACAD2 = sAppstring
+                    For Each sAppstring In nFinalList
+                        If sAppstring.Contains("2025") = True Then
+                            ' The years are checked in the order 2025, 2024, 2023, and only the first
+                            ' match is stored. A path containing none of them leaves every setting
+                            ' unchanged, and the last found path that matches is launched.
+                            WCFSettings.ACAD3 = sAppstring
                             WCFSettings.CurrentAcadPath = sAppstring
                         Else
-                            If sAppstring.Contains("2023") = True Then
-                                WCFSettings.ACAD1 = sAppstring
+                            If sAppstring.Contains("2024") = True Then
+                                WCFSettings.ACAD2 = sAppstring
                                 WCFSettings.CurrentAcadPath = sAppstring
+                            Else
+                                If sAppstring.Contains("2023") = True Then
+                                    WCFSettings.ACAD1 = sAppstring
+                                    WCFSettings.CurrentAcadPath = sAppstring
+                                End If
                             End If
                         End If
-                    End If
+                    Next
 
 
                 End If
@@ -141,8 +142,8 @@ Public Class clsWCFCommunicationLibrary
                 Dim nCount_1 As Integer = 0
 
                 ' This polls on the constructor's own thread, so New does not return until a
-                ' connection succeeds or the user stops it. It also runs when block 2 launched
-                ' nothing.
+                ' connection succeeds or the user stops it. When block 2 launched nothing, the user
+                ' is asked after the first attempt.
                 While bHasConnected = False
                     System.Threading.Thread.Sleep(2000)
                     bHasConnected = ConnectToWCFTransmitter()
@@ -154,7 +155,7 @@ Public Class clsWCFCommunicationLibrary
                     ' At one attempt every 2 seconds, 250 attempts is about 500 seconds (8 min 20
                     ' s) before the user is asked. Yes resets the count for another 250; No leaves
                     ' bHasConnected False.
-                    If nCount_1 = 250 Then
+                    If nCount_1 = 250 Or My.Computer.FileSystem.FileExists(WCFSettings.CurrentAcadPath) = False Then
                         If MsgBox("The AutoCAD WCF Server is not responding to repeated requests for communication. Do you wish to continue trying?", MsgBoxStyle.YesNo, "Server not responding") = MsgBoxResult.Yes Then
                             nCount_1 = 0
                         Else
@@ -473,8 +474,8 @@ Public Class clsWCFCommunicationLibrary
                             ByVal psErrorDescription As String)
 
         GenerateEventLogEntry(enumLogSourceTypes.SCIMWCFTransmitter, psProcName, psProcName, _
-                               vbCr + "Exiting proc " + psProcName, _
-                               EventLogEntryType.Information, _
+                               vbCr + "Exception in proc " + psProcName + ": " + psErrorDescription, _
+                               EventLogEntryType.Error, _
                                enumDiagnosticRecordType.SCIM_Event_ID.Application_Info)
 
     End Sub

@@ -58,8 +58,6 @@ Partial Public Class frmmProperties
             ' get the active document.
             ActiveDoc = objInvApp.ActiveDocument
 
-            btnCancel.Enabled = False
-
             If IsAssembly = True Then
                 lblName.Text = "Assembly Name:"
             Else
@@ -80,6 +78,9 @@ Partial Public Class frmmProperties
             txtMatCode.Text = ActiveDoc.PropertySets.Item("Design Tracking Properties").Item("Stock Number").Value
             ' Kept so Cancel can put the text box back to the stored stock number.
             m_OriginalMatCode = txtMatCode.Text
+            ' Loading the stored code raises TextChanged, so the buttons are set after it.
+            btnCancel.Enabled = False
+            btnClose.Enabled = True
 
             Dim bndSource As New BindingSource
 
@@ -223,6 +224,8 @@ Partial Public Class frmmProperties
 
             MatFilter = cboMaterial.Text.ToUpper
             ThkFilter = cboThickness.Text.ToUpper
+            ' As in Update, thickness text that is not a number, blank included, means all.
+            If Not IsNumeric(ThkFilter) Then ThkFilter = "ALL"
             For Each oCompOcc In oCompDef.Occurrences
 
                 ' Occurrences with no descriptor or a missing file are skipped before their

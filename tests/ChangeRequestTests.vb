@@ -4,13 +4,16 @@ Imports Xunit
 Public Class ChangeRequestTests
 
     ''' <summary>
-    ''' A caller's request: it changes the document's description.
+    ''' A caller's request: it changes the document's description and reports the outcome it is given.
     ''' </summary>
     Private Class DescriptionRequest
         Inherits ChangeRequest
 
-        Public Overrides Sub OnExecute(ByVal document As Inventor.Document, ByVal context As Inventor.NameValueMap, ByVal succeeded As Boolean)
+        Public Succeeds As Boolean = True
+
+        Public Overrides Sub OnExecute(ByVal document As Inventor.Document, ByVal context As Inventor.NameValueMap, ByRef succeeded As Boolean)
             document.PropertySets.Item("Design Tracking Properties").Item("Description").Value = "Changed by request"
+            succeeded = Succeeds
         End Sub
     End Class
 
@@ -27,6 +30,13 @@ Public Class ChangeRequestTests
         Assert.Equal("Changed by request", document.PropertySets.Item("Design Tracking Properties").Item("Description").Value)
         Assert.Null(processorField.GetValue(request))
         request.Terminate()
+
+        ' The host undoes a change that its request reports as failed.
+        Dim description As Inventor.Property = document.PropertySets.Item("Design Tracking Properties").Item("Description")
+        description.Value = "Side"
+        request.Succeeds = False
+        request.Execute(session.Application, New Inventor.ChangeDefinition, document)
+        Assert.Equal("Side", description.Value)
     End Sub
 
 End Class

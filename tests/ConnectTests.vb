@@ -79,6 +79,26 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
+    Public Sub AnImportThatDidNotStartIsReportedAndNotWaitedFor()
+        Dim session = StartOn("Cabinet.iam")
+        For Each occurrence As ComponentOccurrence In session.Application.ActiveDocument.ComponentDefinition.Occurrences
+            occurrence.Visible = False
+        Next
+        IO.File.Delete("C:\rcim_work\temp.iscc")
+
+        ' Should the command wait for ever, ending acad ends the wait.
+        Using watchdog As New Timer With {.Interval = 20000, .Enabled = True}
+            AddHandler watchdog.Tick, Sub() Array.ForEach(Process.GetProcessesByName("acad"), Sub(acad) acad.Kill())
+            Using watcher As New ModalWatcher
+                Example.Host.Press(session.Application, "SylaNia 3D Connect")
+                Assert.Single(watcher.Messages, Function(m) m.EndsWith("RunSCIMinACAD at stage 8 in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & "AutoCAD did not start the SylaNia 3D import."))
+            End Using
+        End Using
+        WaitForAcadToEnd()
+        Assert.DoesNotContain("GetVariable USERI3", IO.File.ReadAllText(AcadLog))
+    End Sub
+
+    <Fact>
     Public Sub MillimetrePartsSetTheDrawingToMetricUnits()
         Dim session = StartOn("Side.ipt")
         session.Application.ActiveDocument.UnitsOfMeasure.LengthUnits = UnitsTypeEnum.kMillimeterLengthUnits

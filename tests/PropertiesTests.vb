@@ -116,6 +116,7 @@ Public Class PropertiesTests
         Dim messages = OnDialog(session, Sub(dialog)
                                              dialog.txtMatCode.Text = "mdf075"
                                              dialog.cboMaterial.Text = "MDF"
+                                             dialog.cboThickness.Text = ""
                                              dialog.btnApply.PerformClick()
                                              dialog.btnClose.PerformClick()
                                          End Sub)

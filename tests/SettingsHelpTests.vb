@@ -45,27 +45,42 @@ Public Class SettingsHelpTests
     End Sub
 
     <Fact>
-    Public Sub HelpOpensTheHelpFileInTheViewer()
+    Public Sub SettingsWithNoDocumentActiveHandsNothingOn()
+        Dim application As Inventor.Application = StartOn("Shelf.ipt").Application
+        IO.File.Delete(AppFolder & "SylaNia3DProperties.xml")
+        application.ActiveDocument = Nothing
+
+        Example.Host.Press(application, "Settings")
+
+        Assert.False(IO.File.Exists(AppFolder & "SylaNia3DProperties.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheHelpFileInTheViewerWithOrWithoutADocument()
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ValnoTiaTests")
         Dim viewer As String = IO.Path.Combine(folder, "viewer.sh")
         Dim opened As String = IO.Path.Combine(folder, "viewer.txt")
         IO.Directory.CreateDirectory(folder)
-        IO.File.Delete(opened)
         IO.File.WriteAllText(viewer, "#!/bin/sh" & vbLf & "echo ""$@"" > " & opened & vbLf)
         Process.Start("chmod", "+x " & viewer).WaitForExit()
         Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", viewer)
+        Dim application As Inventor.Application = StartOn("Side.ipt").Application
         Try
-            Example.Host.Press(StartOn("Side.ipt").Application, "Help")
-            Dim deadline As Date = Date.Now.AddSeconds(10)
-            While Not IO.File.Exists(opened) And Date.Now < deadline
-                Threading.Thread.Sleep(100)
-            End While
-            Threading.Thread.Sleep(200)
+            For Each document As Inventor.Document In {application.ActiveDocument, Nothing}
+                IO.File.Delete(opened)
+                application.ActiveDocument = document
+                Example.Host.Press(application, "Help")
+                Dim deadline As Date = Date.Now.AddSeconds(10)
+                While Not IO.File.Exists(opened) And Date.Now < deadline
+                    Threading.Thread.Sleep(100)
+                End While
+                Threading.Thread.Sleep(200)
+                Assert.Equal(AppFolder & "SylaNia3D.chm", IO.File.ReadAllText(opened).Trim())
+            Next
         Finally
             Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", Nothing)
         End Try
 
-        Assert.Equal(AppFolder & "SylaNia3D.chm", IO.File.ReadAllText(opened).Trim())
         Assert.True(IO.File.Exists(AppFolder & "SylaNia3D.chm"))
     End Sub
 

@@ -189,11 +189,14 @@ Namespace Inventor
         Public Event OnTerminate()
 
         ''' <summary>
-        ''' Runs the change on the document, then ends the processor. Returns whether it succeeded.
+        ''' Runs the change on the document, undoes it when it did not succeed, then ends the
+        ''' processor. Returns whether it succeeded.
         ''' </summary>
         Public Function Execute(document As _Document) As Boolean
+            Dim change As New Transaction(CType(document, Document), "Change")
             Dim succeeded As Boolean = True
             RaiseEvent OnExecute(document, New NameValueMap, succeeded)
+            If succeeded Then change.End() Else change.Abort()
             RaiseEvent OnTerminate()
             Return succeeded
         End Function

@@ -60,10 +60,12 @@ Class Drawing
     End Sub
 
     ''' <summary>
-    ''' The import runs at once here: USERI3 goes back to 0.
+    ''' The import runs at once here: USERI3 goes back to 0. Without the connect file that the add-in
+    ''' writes (in the working folder it shares) there is nothing to import, and the import fails.
     ''' </summary>
     Public Function SCIMConnect() As Boolean Implements interSCIM__AutoCad_WCF_API.SCIMConnect
         Log("SCIMConnect")
+        If Not File.Exists("C:\rcim_work\temp.iscc") Then Return False
         SetVariable("USERI3", "0")
         Return True
     End Function
