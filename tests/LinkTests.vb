@@ -97,7 +97,7 @@ Public Class LinkTests
             Settings.NoWCF = False
         End Try
 
-        Assert.Empty(Process.GetProcessesByName("acad"))
+        Assert.Empty(RunningAcads())
         Assert.False(IO.File.Exists(AcadLog))
     End Sub
 

@@ -24,11 +24,26 @@ Public Module TestSupport
     ''' </summary>
     Public Sub WaitForAcadToEnd()
         Dim deadline As Date = Date.Now.AddSeconds(10)
-        While Process.GetProcessesByName("acad").Length > 0 And Date.Now < deadline
+        While RunningAcads().Length > 0 And Date.Now < deadline
             Threading.Thread.Sleep(100)
         End While
-        Xunit.Assert.Empty(Process.GetProcessesByName("acad"))
+        Xunit.Assert.Empty(RunningAcads())
     End Sub
+
+    ''' <summary>
+    ''' The acad programs that still run. Mono reaps an ended child on its finalizer thread, so one that
+    ''' has ended stays listed, as a zombie (state Z), for as long as that thread is busy.
+    ''' </summary>
+    Public Function RunningAcads() As Process()
+        Return Process.GetProcessesByName("acad").Where(
+            Function(acad)
+                Try
+                    Return Not IO.File.ReadAllText("/proc/" & acad.Id & "/stat").Contains(") Z ")
+                Catch ex As IO.IOException
+                    Return False
+                End Try
+            End Function).ToArray()
+    End Function
 
     Public Function Buttons(ByVal application As Inventor.Application) As List(Of Inventor.ButtonDefinition)
         Return application.CommandManager.ControlDefinitions
