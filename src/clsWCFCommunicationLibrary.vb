@@ -33,7 +33,7 @@ Public Class clsWCFCommunicationLibrary
     Public AppSettingsFolder As String = "C:\Users\Public\Documents\BraviNor.Com\SylaNia3D\"
 
     Public Sub New()
-        Dim sProcName As String = System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+        Dim sProcName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
 
 
         dMsgBox("Before CreateWCFStartUpFlag")
@@ -63,7 +63,7 @@ Public Class clsWCFCommunicationLibrary
                 End If
             End If
 
-            Dim nFinalList As New List(Of String)
+            Dim lstFoundFiles As New List(Of String)
 
 
             dMsgBox(sAppstring)
@@ -72,15 +72,15 @@ Public Class clsWCFCommunicationLibrary
                 dMsgBox("Block ID 1")
                 If My.Computer.FileSystem.FileExists(WCFSettings.CurrentAcadPath) = False Then
                     dMsgBox("CurrentAcadPath does not exist")
-                    For Each pdtFileName As String In WCFSettings.AutocadFileNames
+                    For Each sFileName As String In WCFSettings.AutocadFileNames
 
-                        Dim sFiles2 As Collections.ObjectModel.ReadOnlyCollection(Of String)
+                        Dim sFiles As Collections.ObjectModel.ReadOnlyCollection(Of String)
                         ' This searches every subfolder under Program Files\Autodesk for each file
                         ' name. Any exception from the search goes to the Catch below, and block 2
                         ' still runs.
-                        sFiles2 = My.Computer.FileSystem.GetFiles(My.Computer.FileSystem.SpecialDirectories.ProgramFiles + "\Autodesk", FileIO.SearchOption.SearchAllSubDirectories, pdtFileName)
-                        For Each ibFileName As String In sFiles2
-                            nFinalList.Add(ibFileName)
+                        sFiles = My.Computer.FileSystem.GetFiles(My.Computer.FileSystem.SpecialDirectories.ProgramFiles + "\Autodesk", FileIO.SearchOption.SearchAllSubDirectories, sFileName)
+                        For Each sFoundFile As String In sFiles
+                            lstFoundFiles.Add(sFoundFile)
 
                         Next
 
@@ -89,7 +89,7 @@ Public Class clsWCFCommunicationLibrary
                     'code to check to see if the "current" application currently running, matches one of the pre-set versions
                     'And add it to the list if it is a vallid version.
 
-                    For Each sAppstring In nFinalList
+                    For Each sAppstring In lstFoundFiles
                         If sAppstring.Contains("2025") = True Then
                             ' The years are checked in the order 2025, 2024, 2023, and only the first
                             ' match is stored. A path containing none of them leaves every setting
@@ -113,9 +113,7 @@ Public Class clsWCFCommunicationLibrary
                 End If
 
             Catch ex As Exception
-                Dim smsg As String = ex.Message
-
-                MsgBox("An exception has occured in " & sProcName & " in block ID 1. The reported exception details are: " & vbCrLf & smsg)
+                MsgBox("An exception has occured in " & sProcName & " in block ID 1. The reported exception details are: " & vbCrLf & ex.Message)
             End Try
 
             Try
@@ -130,16 +128,14 @@ Public Class clsWCFCommunicationLibrary
 
 
             Catch ex As Exception
-                Dim smsg As String = ex.Message
-
-                MsgBox("An exception has occured in " & sProcName & " in block ID 2. The reported exception details are: " & vbCrLf & smsg)
+                MsgBox("An exception has occured in " & sProcName & " in block ID 2. The reported exception details are: " & vbCrLf & ex.Message)
             End Try
 
 
             Try
                 dMsgBox("Block ID 3")
 
-                Dim nCount_1 As Integer = 0
+                Dim nAttemptCount As Integer = 0
 
                 ' This polls on the constructor's own thread, so New does not return until a
                 ' connection succeeds or the user stops it. When block 2 launched nothing, the user
@@ -150,14 +146,14 @@ Public Class clsWCFCommunicationLibrary
 
 
 
-                    nCount_1 = nCount_1 + 1
+                    nAttemptCount = nAttemptCount + 1
 
                     ' At one attempt every 2 seconds, 250 attempts is about 500 seconds (8 min 20
                     ' s) before the user is asked. Yes resets the count for another 250; No leaves
                     ' bHasConnected False.
-                    If nCount_1 = 250 Or My.Computer.FileSystem.FileExists(WCFSettings.CurrentAcadPath) = False Then
+                    If nAttemptCount = 250 Or My.Computer.FileSystem.FileExists(WCFSettings.CurrentAcadPath) = False Then
                         If MsgBox("The AutoCAD WCF Server is not responding to repeated requests for communication. Do you wish to continue trying?", MsgBoxStyle.YesNo, "Server not responding") = MsgBoxResult.Yes Then
-                            nCount_1 = 0
+                            nAttemptCount = 0
                         Else
                             Exit While
                         End If
@@ -165,9 +161,7 @@ Public Class clsWCFCommunicationLibrary
                 End While
 
             Catch ex As Exception
-                Dim smsg As String = ex.Message
-
-                MsgBox("An exception has occured in " & sProcName & " in block ID 3. The reported exception details are: " & vbCrLf & smsg)
+                MsgBox("An exception has occured in " & sProcName & " in block ID 3. The reported exception details are: " & vbCrLf & ex.Message)
             End Try
 
 
@@ -176,29 +170,29 @@ Public Class clsWCFCommunicationLibrary
     End Sub
 
     Public Function GetVar(ByVal psString As String) As String
-        Dim sProcName As String = "nothing"
+        Dim sRetVal As String = "nothing"
         If WCFSettings.NoWCF = True Then
-            sProcName = ""
+            sRetVal = ""
 
         Else
             Try
 
-                sProcName = objAutoCADWCFInterface.Proxy.GetVariable(psString)
+                sRetVal = objAutoCADWCFInterface.Proxy.GetVariable(psString)
             Catch ex As Exception
-                ' The Integer 0 is converted to the String "0", so a failed call returns "0". The
-                ' "nothing" start value is never returned when NoWCF is False.
-                sProcName = 0
+                ' A failed call returns "0". The "nothing" start value is never returned when NoWCF
+                ' is False.
+                sRetVal = "0"
             End Try
 
         End If
 
-        Return sProcName
+        Return sRetVal
     End Function
 
     Public Function SetVar(ByVal var As String, val As String) As String
-        Dim sProcName As String = "nothing"
+        Dim sRetVal As String = "nothing"
         If WCFSettings.NoWCF = True Then
-            sProcName = ""
+            sRetVal = ""
         Else
             Try
 
@@ -209,7 +203,7 @@ Public Class clsWCFCommunicationLibrary
 
         ' When NoWCF is False, this always returns the literal "nothing", whether SetVariable
         ' succeeded or failed.
-        Return sProcName
+        Return sRetVal
     End Function
     Public Function SCIMCONNECT() As Boolean
         Dim bRetVal As Boolean = False
@@ -377,7 +371,7 @@ Public Class clsWCFCommunicationLibrary
     End Sub
 
     Public Sub CreateWCFStartUpFlag()
-        Dim sProcName As String = System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+        Dim sProcName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
 
         Try
 
@@ -413,9 +407,7 @@ Public Class clsWCFCommunicationLibrary
             End If
         Catch ex As Exception
 
-            Dim smsg As String = ex.Message
-
-            MsgBox("An exception has occured in " & sProcName & ". The reported exception details are: " & vbCrLf & smsg)
+            MsgBox("An exception has occured in " & sProcName & ". The reported exception details are: " & vbCrLf & ex.Message)
 
         End Try
 
@@ -440,7 +432,7 @@ Public Class clsWCFCommunicationLibrary
             ' "clsWCFCommunicationLibrary:LogFuncEntry".
             psMessage = psMessage + vbCrLf + psModule + ":" + psProc
             objEventLog.Source = MySource
-            objEventLog.WriteEntry(System.Convert.ToString(SourceName.ToString()) + System.Convert.ToString(psMessage), psMessageType)
+            objEventLog.WriteEntry(SourceName.ToString() + psMessage, psMessageType)
         Catch ex As Exception
         Finally
             objEventLog.Dispose()
