@@ -144,48 +144,46 @@ Friend Class ValnoTiaCmd
         Me.ActiveDoc = objInvApp.ActiveDocument
 
         objDocCollection = objInvApp.Documents
-        Dim objFrmProgress As frmProgressBar
-        objFrmProgress = frmProgressBar1
-        objFrmProgress.Show()
-        objFrmProgress.lblProgress.Text = "Developing the drawing information..."
-        objFrmProgress.Refresh()
-        objFrmProgress.PrgrsBar.Value = 40
-        objFrmProgress.PrgrsBar.Refresh()
+        frmProgressBar1.Show()
+        frmProgressBar1.lblProgress.Text = "Developing the drawing information..."
+        frmProgressBar1.Refresh()
+        frmProgressBar1.PrgrsBar.Value = 40
+        frmProgressBar1.PrgrsBar.Refresh()
         objInvApp.UserInterfaceManager.DoEvents()
 
-        objFrmProgress.lblProgress.Text = "Developing the drawing information..."
-        objFrmProgress.Refresh()
-        objFrmProgress.PrgrsBar.Value = 40
-        objFrmProgress.PrgrsBar.Refresh()
+        frmProgressBar1.lblProgress.Text = "Developing the drawing information..."
+        frmProgressBar1.Refresh()
+        frmProgressBar1.PrgrsBar.Value = 40
+        frmProgressBar1.PrgrsBar.Refresh()
         objInvApp.UserInterfaceManager.DoEvents()
 
         Try
             ReadSCIMSettings()
         Catch myERROR As Exception
             MessageBox.Show("Getting SylaNia Settings: " & myERROR.ToString)
-            objFrmProgress.Close()
+            frmProgressBar1.Close()
             Exit Sub
         End Try
         'Export the BOM to the DWG file path
         Try
             If IsAssembly Then
-                objFrmProgress.lblProgress.Text = "Exporting the Bill of Materials..."
-                objFrmProgress.Refresh()
-                objFrmProgress.PrgrsBar.Value = 60
-                objFrmProgress.PrgrsBar.Refresh()
+                frmProgressBar1.lblProgress.Text = "Exporting the Bill of Materials..."
+                frmProgressBar1.Refresh()
+                frmProgressBar1.PrgrsBar.Value = 60
+                frmProgressBar1.PrgrsBar.Refresh()
                 objInvApp.UserInterfaceManager.DoEvents()
                 BOMExport()
             End If
         Catch myERROR As Exception
             MessageBox.Show("Exporting the Bill of Materials: " & myERROR.ToString)
-            objFrmProgress.Close()
+            frmProgressBar1.Close()
             Exit Sub
         End Try
         Try
-            objFrmProgress.lblProgress.Text = "Examining the Parts..."
-            objFrmProgress.Refresh()
-            objFrmProgress.PrgrsBar.Value = 70
-            objFrmProgress.PrgrsBar.Refresh()
+            frmProgressBar1.lblProgress.Text = "Examining the Parts..."
+            frmProgressBar1.Refresh()
+            frmProgressBar1.PrgrsBar.Value = 70
+            frmProgressBar1.PrgrsBar.Refresh()
             objInvApp.UserInterfaceManager.DoEvents()
             ' The transaction must start before GetPartInfo so that its changes can be rolled back
             ' by the Abort below.
@@ -193,7 +191,7 @@ Friend Class ValnoTiaCmd
             GetPartInfo(False)
         Catch myERROR As Exception
             MessageBox.Show("Examining Part/Assembly: " & myERROR.ToString)
-            objFrmProgress.Close()
+            frmProgressBar1.Close()
             Exit Sub
         End Try
         Try
@@ -203,14 +201,14 @@ Friend Class ValnoTiaCmd
         Catch myERROR As Exception
             MessageBox.Show("Developing AutoCAD Drawing: " & myERROR.ToString)
             oTransaction.Abort()
-            objFrmProgress.Close()
+            frmProgressBar1.Close()
             Exit Sub
         End Try
         Try
-            objFrmProgress.lblProgress.Text = "Developing SylaNia 3D Connect information..."
-            objFrmProgress.Refresh()
-            objFrmProgress.PrgrsBar.Value = 75
-            objFrmProgress.PrgrsBar.Refresh()
+            frmProgressBar1.lblProgress.Text = "Developing SylaNia 3D Connect information..."
+            frmProgressBar1.Refresh()
+            frmProgressBar1.PrgrsBar.Value = 75
+            frmProgressBar1.PrgrsBar.Refresh()
             objInvApp.UserInterfaceManager.DoEvents()
             ' With no parts, temp.iscc is not written, and any copy left from an earlier run stays
             ' in place.
@@ -220,14 +218,14 @@ Friend Class ValnoTiaCmd
         Catch myERROR As Exception
             MessageBox.Show("Writing Part Names: " & myERROR.ToString)
             oTransaction.Abort()
-            objFrmProgress.Close()
+            frmProgressBar1.Close()
             Exit Sub
         End Try
 
-        objFrmProgress.lblProgress.Text = "Defining Features..."
-        objFrmProgress.Refresh()
-        objFrmProgress.PrgrsBar.Value = 80
-        objFrmProgress.PrgrsBar.Refresh()
+        frmProgressBar1.lblProgress.Text = "Defining Features..."
+        frmProgressBar1.Refresh()
+        frmProgressBar1.PrgrsBar.Value = 80
+        frmProgressBar1.PrgrsBar.Refresh()
         objInvApp.UserInterfaceManager.DoEvents()
 
         ' Rolls back everything done since "Hide Parts" started, so the document does not keep
@@ -247,20 +245,20 @@ Friend Class ValnoTiaCmd
                     Catch ex As Exception
                     End Try
                 Case MsgBoxResult.No
-                    objFrmProgress.Close()
-                    objFrmProgress.Dispose()
+                    frmProgressBar1.Close()
+                    frmProgressBar1.Dispose()
                     Exit Sub
             End Select
         End If
         RunSCIMinACAD(SCIMConnectACIM)
-        objFrmProgress.lblProgress.Text = "Finished all processes."
-        objFrmProgress.Refresh()
-        objFrmProgress.PrgrsBar.Value = 100
-        objFrmProgress.PrgrsBar.Refresh()
+        frmProgressBar1.lblProgress.Text = "Finished all processes."
+        frmProgressBar1.Refresh()
+        frmProgressBar1.PrgrsBar.Value = 100
+        frmProgressBar1.PrgrsBar.Refresh()
         objInvApp.UserInterfaceManager.DoEvents()
 
-        objFrmProgress.Close()
-        Me.frmProgressBar1.Dispose()
+        frmProgressBar1.Close()
+        frmProgressBar1.Dispose()
 
         If ShowResultFolder Then
             Try
@@ -384,8 +382,8 @@ Friend Class ValnoTiaCmd
     Private Sub RunSCIMinACAD(Optional ByVal SCIMConnectACIM As Boolean = False)
 
         ' Method name used in the stage error messages.
-        Dim sMsg As String = System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
-        Dim iStage As String = ""
+        Dim sProcName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
+        Dim iStage As Integer = 0
         dMsgBox("Before objwcfcom creation")
 
         Dim objSCIMCom As New clsWCFCommunicationLibrary
@@ -398,7 +396,7 @@ Friend Class ValnoTiaCmd
         Dim UnitIntType As Inventor.UnitsTypeEnum
         Dim UnitMeasurementVar As String
         Dim Viewdir As Inventor.UnitVector
-        Dim Command2 As String
+        Dim AcadCommand As String
         Dim DrwgPath As String
         Dim ActionString As String
         Dim bConnected As Boolean = False
@@ -410,8 +408,7 @@ Friend Class ValnoTiaCmd
             DrwgPath = DwgName.Replace("\", "/")
             DrwgPath += ".dwg"
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         iStage = iStage + 1
 
@@ -422,7 +419,7 @@ Friend Class ValnoTiaCmd
             dMsgBox("About to send first command")
             ' USERI3 = 1 marks an import as busy. The wait loop further down runs until the acad
             ' side sets it back to 0.
-            objSCIMCom.SetVar("USERI3", CType(1, String))
+            objSCIMCom.SetVar("USERI3", "1")
             ' FILEDIA 0 makes file prompts read from the command line instead of opening dialogs,
             ' which the insert below relies on.
             objSCIMCom.AcadSendCommand("FILEDIA 0 ")
@@ -449,8 +446,7 @@ Friend Class ValnoTiaCmd
             System.Threading.Thread.Sleep(3000)
             dMsgBox("Sent")
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         iStage = iStage + 1
         Try
@@ -485,8 +481,7 @@ Friend Class ValnoTiaCmd
             ' The trailing space ends the command, the same as pressing Enter.
             objSCIMCom.AcadSendCommand(UnitMeasurementVar)
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         iStage = iStage + 1
 
@@ -497,29 +492,26 @@ Friend Class ValnoTiaCmd
                 Viewdir = CType(ActiveDoc, Inventor.PartDocument).DisplaySettings.GroundPlaneSettings.FrontDirection
             End If
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         iStage = iStage + 1
         Try
             ' When the model's front direction has no Y component (|Y| below 0.0001), everything
             ' is rotated 90 degrees about the X axis through the origin.
             If Math.Abs(Viewdir.Y) < 1.0E-04 Then
-                Command2 = "Rotate3D" & vbCr & "all" & vbCr & vbCr & "Xaxis" & vbCr & "0,0,0" & vbCr & "90" & vbCr
-                objSCIMCom.AcadSendCommand(Command2)
+                AcadCommand = "Rotate3D" & vbCr & "all" & vbCr & vbCr & "Xaxis" & vbCr & "0,0,0" & vbCr & "90" & vbCr
+                objSCIMCom.AcadSendCommand(AcadCommand)
             End If
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         iStage = iStage + 1
         Try
             ' Views from the +X, -Y, +Z side toward the origin.
-            Command2 = "-Vpoint" & vbCr & "1,-1,1" & vbCr
-            objSCIMCom.AcadSendCommand(Command2)
+            AcadCommand = "-Vpoint" & vbCr & "1,-1,1" & vbCr
+            objSCIMCom.AcadSendCommand(AcadCommand)
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         objSCIMCom.AcadSendCommand("ZOOM EXTENTS ")
         iStage = iStage + 1
@@ -530,8 +522,7 @@ Friend Class ValnoTiaCmd
             frmProgressBar1.PrgrsBar.Refresh()
             objInvApp.UserInterfaceManager.DoEvents()
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
 
         iStage = iStage + 1
@@ -539,7 +530,7 @@ Friend Class ValnoTiaCmd
             ' Both result outputs are cleared first, so values from an earlier run cannot open a
             ' folder.
             ResultFileFolder = ""
-            objSCIMCom.SetVar("USERI4", CType(0, String))
+            objSCIMCom.SetVar("USERI4", "0")
 
             If SCIMConnectACIM Then
                 ' USERS2 passes the mode to the acad side: "ACIM" or empty.
@@ -556,8 +547,7 @@ Friend Class ValnoTiaCmd
             ' not waited for.
             If bConnected = False Then Throw New Exception("AutoCAD did not start the SylaNia 3D import.")
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         ' Waits 3 s after SCIMCONNECT before polling starts.
         System.Threading.Thread.Sleep(3000)
@@ -569,8 +559,7 @@ Friend Class ValnoTiaCmd
                 Application.DoEvents()
             End While
         Catch ex As Exception
-            Dim ExceptionStr As String = ex.Message.ToString()
-            MsgBox(sMsg & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ExceptionStr, MsgBoxStyle.ApplicationModal, Nothing)
+            MsgBox(sProcName & " at stage " & iStage.ToString() & " in ValnoTiaCmd.vb has thrown an exception. The error data is displayed below. " & vbCrLf & ex.Message, MsgBoxStyle.ApplicationModal, Nothing)
         End Try
         ActionString = objSCIMCom.GetVar("USERS3")
         ' USERI4: 0 hides and 1 shows the result folder. Any other value leaves ShowResultFolder
