@@ -241,19 +241,19 @@ Namespace ValnoTiaion
                 ' Placed after the target add-ins panel, not before it, because of the trailing
                 ' False. The internal name and client ID must stay distinct from those of the
                 ' assembly panel.
-                Dim ribbonpanel2 As RibbonPanel = ribbons("Part").RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "PartEnvironmentsRouterCIM3DPanel", "PartRouterCIM3DClientID", "id_PanelP_EnvironmentsAddIns", False)
+                Dim ribbonPanelPart As RibbonPanel = ribbons("Part").RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "PartEnvironmentsRouterCIM3DPanel", "PartRouterCIM3DClientID", "id_PanelP_EnvironmentsAddIns", False)
                 ' The two True arguments show this first button with a large icon and its text.
                 ' The other three use the defaults.
-                ribbonpanel2.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
-                ribbonpanel2.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
-                ribbonpanel2.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
-                ribbonpanel2.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+                ribbonPanelPart.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
+                ribbonPanelPart.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                ribbonPanelPart.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                ribbonPanelPart.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
 
-                Dim ribbonpanel3 As RibbonPanel = ribbonAssm.RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "AssmEnvironmentsRouterCIM3DPanel", "AssmRouterCIM3DClientID", "id_PanelA_EnvironmentsAddIns", False)
-                ribbonpanel3.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
-                ribbonpanel3.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
-                ribbonpanel3.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
-                ribbonpanel3.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
+                Dim ribbonPanelAssm As RibbonPanel = ribbonAssm.RibbonTabs("id_TabEnvironments").RibbonPanels.Add("Router-CIM", "AssmEnvironmentsRouterCIM3DPanel", "AssmRouterCIM3DClientID", "id_PanelA_EnvironmentsAddIns", False)
+                ribbonPanelAssm.CommandControls.AddButton(m_MfgPropertiesCmd.ButtonDefinition, True, True)
+                ribbonPanelAssm.CommandControls.AddButton(m_ValnoTiaCmd.ButtonDefinition)
+                ribbonPanelAssm.CommandControls.AddButton(m_SylaNiaSettingsCmd.ButtonDefinition)
+                ribbonPanelAssm.CommandControls.AddButton(m_SylaNiaHelpCmd.ButtonDefinition)
 
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -265,14 +265,11 @@ Namespace ValnoTiaion
         ''' resource matches, the stream is Nothing and the Icon constructor fails.
         ''' </summary>
         Private Function GetEmbeddedIcon(strName As String) As System.Drawing.Icon
-            Dim strIconResourceName As String
             Dim oStream As System.IO.Stream
             Dim oIcon As System.Drawing.Icon
 
-            strIconResourceName = strName
-
             'Load the icon from resources
-            oStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strIconResourceName)
+            oStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strName)
 
             oIcon = New System.Drawing.Icon(oStream)
 
