@@ -402,7 +402,7 @@ NextOccurrence:
     ''' </summary>
     Private Sub processAllSubOcc(oCompOcc As Inventor.ComponentOccurrence, newMatCode As String, MatFilter As String, ThkFilter As String)
 
-        Dim oCompOcc2 As Inventor.ComponentOccurrence
+        Dim oSubOcc As Inventor.ComponentOccurrence
         Dim strMaterial As String
         Dim dblThickness As Double
         Dim IsChanged As Boolean
@@ -414,15 +414,15 @@ NextOccurrence:
         Dim strMatThickness As String
         Dim strComments As String
 
-        For Each oCompOcc2 In oCompOcc.SubOccurrences
-            If IsNothing(oCompOcc2.ReferencedDocumentDescriptor) = True Then GoTo NextOccurrence2
-            If oCompOcc2.ReferencedDocumentDescriptor.ReferenceMissing = True Then GoTo NextOccurrence2
+        For Each oSubOcc In oCompOcc.SubOccurrences
+            If IsNothing(oSubOcc.ReferencedDocumentDescriptor) = True Then GoTo NextSubOccurrence
+            If oSubOcc.ReferencedDocumentDescriptor.ReferenceMissing = True Then GoTo NextSubOccurrence
 
-            If oCompOcc2.SubOccurrences.Count = 0 Then
-                If oCompOcc2.DefinitionDocumentType = DocumentTypeEnum.kPartDocumentObject Then
+            If oSubOcc.SubOccurrences.Count = 0 Then
+                If oSubOcc.DefinitionDocumentType = DocumentTypeEnum.kPartDocumentObject Then
 
-                    If oCompOcc2.MassProperties.Area > 0.00001 Then
-                        doc = CType(oCompOcc2.Definition, PartComponentDefinition).Document
+                    If oSubOcc.MassProperties.Area > 0.00001 Then
+                        doc = CType(oSubOcc.Definition, PartComponentDefinition).Document
 
                         strPartName = doc.FullDocumentName
                         strPartName = System.IO.Path.GetFileName(strPartName)
@@ -501,7 +501,7 @@ NextOccurrence:
 
             End If
 
-NextOccurrence2:
+NextSubOccurrence:
         Next
 
     End Sub
